@@ -78,13 +78,10 @@ Public Class PingService
         '
         Me.PingTimer.Interval = 3600000
         '
-        'ServiceController1
-        '
-        Me.ServiceController1.ServiceName = "PingService"
-        '
         'PingService
         '
         Me.ServiceName = "PingService"
+        Me.CanPauseAndContinue = True
         CType(Me.EventLog1, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.PingTimer, System.ComponentModel.ISupportInitialize).EndInit()
 
