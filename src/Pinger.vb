@@ -10,6 +10,8 @@ Class Pinger
             s.Connect(ServerIP)
         Catch e As Exception
             Return -1
+        Finally
+            s.Close()
         End Try
         Return 1
     End Function

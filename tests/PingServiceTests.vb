@@ -61,6 +61,12 @@ Public Class PingServiceTests
         Dim p As New Global.PingService.Pinger()
         Assert.Equal(1, p.Ping("localhost"))
         Assert.Equal(-1, p.Ping("no-such-host.invalid"))
+        ' Each probe must release its socket, or handles pile up while the service runs.
+        Dim before As Integer = Directory.GetFileSystemEntries("/proc/self/fd").Length
+        For i As Integer = 1 To 50
+            p.Ping("localhost")
+        Next
+        Assert.InRange(Directory.GetFileSystemEntries("/proc/self/fd").Length - before, -50, 10)
     End Sub
 
     <Fact>
