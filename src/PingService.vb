@@ -50,7 +50,7 @@ Public Class PingService
 
     ' The main entry point for the process
     <MTAThread()> _
-    Shared Sub Main(ByVal Argh() As String)
+    Shared Sub Main(ByVal args() As String)
         Dim ServicesToRun() As System.ServiceProcess.ServiceBase
 
         ' More than one NT Service may run within the same process.
